@@ -706,7 +706,7 @@ Public Class frmCloudMapping
         dt = ReturnDT(sql)
         If dt.Rows.Count > 1000 Then
             Dim tab1 As New DataTable
-            tab1 = New DataTable
+            tab1 = dt.Clone
             Dim rcount As Integer = 0
             For i = 0 To dt.Rows.Count - 1
                 tab1.ImportRow(dt.Rows(i))
@@ -714,7 +714,7 @@ Public Class frmCloudMapping
                 If rcount = 500 Then
                     BulkInsertQry(TableName, tab1)
                     rcount = 0
-                    tab1 = New DataTable
+                    tab1 = dt.Clone
                 End If
             Next
             If rcount <> 0 Then
@@ -753,7 +753,16 @@ Public Class frmCloudMapping
 
     End Sub
 
+    ''' <summary>
+    ''' Copies the table selected in the list, from the master database on Yes and from the
+    ''' transaction database on No, as Table Only lists them.
+    ''' </summary>
     Private Sub BtnCopyTableWise_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnCopyTableWise.Click
+        If MsgBox("MASTER?", MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
+            TableDatacopy(lstNewTable.SelectedItem, A_MasterName)
+        Else
+            TableDatacopy(lstNewTable.SelectedItem, A_tranName)
+        End If
 
     End Sub
 

@@ -109,6 +109,22 @@ Public Class CloudMappingTests
     End Sub
 
     <Fact>
+    Public Sub Copy_CopiesTheSelectedTableWholeOrInGroupsOf500()
+        If RanInChild(GetType(CloudMappingTests), NameOf(Copy_CopiesTheSelectedTableWholeOrInGroupsOf500)) Then Return
+        Using example As New Example(), answers As New MessageBoxAnswers(Yes.Yes, Yes.No, Yes.OK, Yes.Yes, Yes.Yes, Yes.OK, Yes.Yes)
+            example.Form.BtnMasterdbInsert.PerformClick()
+            example.Form.BtnTableOnly.PerformClick()
+            example.Form.lstNewTable.SelectedItem = "items"
+            example.Form.BtnCopyTableWise.PerformClick()
+            Assert.Equal(example.Rows("master", "SELECT * FROM items ORDER BY 1"), example.Rows("cloud", "SELECT * FROM items ORDER BY 1"))
+            example.Form.lstNewTable.SelectedItem = "itemstock"
+            example.Form.BtnCopyTableWise.PerformClick()
+            Assert.Equal(7, answers.Shown)
+            Assert.Equal(example.Rows("master", "SELECT * FROM itemstock ORDER BY 1"), example.Rows("cloud", "SELECT * FROM itemstock ORDER BY 1"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub OneDayTransfer_RunTwice_LeavesOneCopyOfTheDay()
         If RanInChild(GetType(CloudMappingTests), NameOf(OneDayTransfer_RunTwice_LeavesOneCopyOfTheDay)) Then Return
         Using example As New Example(), answers As New MessageBoxAnswers(Yes.Yes, Yes.No, Yes.OK, Yes.OK, Yes.OK)
@@ -123,6 +139,15 @@ Public Class CloudMappingTests
             Assert.Equal(example.Rows("tran", "SELECT * FROM itemtag WHERE Trandate = '2026-12-01'"), example.Rows("cloud", "SELECT * FROM itemtag"))
             Assert.Equal(example.Rows("tran", "SELECT * FROM itempurch WHERE dcdate = '2026-12-01'"), example.Rows("cloud", "SELECT * FROM itempurch"))
             Assert.Equal(example.Rows("tran", "SELECT * FROM customer WHERE Entrefno < 200 ORDER BY 1"), example.Rows("cloud", "SELECT * FROM customer ORDER BY 1"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Exit_EndsTheProgram()
+        If RanInChild(GetType(CloudMappingTests), NameOf(Exit_EndsTheProgram)) Then Return
+        Using example As New Example()
+            example.Form.BtnExit.PerformClick()
+            Assert.Fail("Exit did not end the program.")
         End Using
     End Sub
 

@@ -25,7 +25,7 @@ cp "$state/gst.zip" "$state/ftp/Downloads/gst.zip"
 cp "$state/gst.zip" "$state/www/downloads/gst.zip"
 
 id "$user" >/dev/null 2>&1 || useradd --badname -M -s /bin/sh "$user"
-usermod -d "$state/ftp" "$user"
+usermod -d "$state/ftp" "$user" 2>/dev/null || true
 echo "$user:$password" | chpasswd
 chown -R "$user" "$state/ftp"
 cat > "$state/vsftpd.conf" <<CONF
