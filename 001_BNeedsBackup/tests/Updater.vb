@@ -1,5 +1,3 @@
-Imports System.Diagnostics
-
 ''' <summary>
 ''' A folder holding the built BNeedsBackup.exe and old BNeedsNew.exe and BNeeds_Installation.exe,
 ''' with the vendor's stand-ins started again (vendor/start.sh), from which the program runs as

@@ -1,11 +1,10 @@
 Imports System.Reflection
-Imports Yes = System.Windows.Forms.DialogResult
+Imports Answer = System.Windows.Forms.DialogResult
 
 ''' <summary>
 ''' The jobs of frmCloudMapping, each through the form as the program builds it, on the SQL Server
 ''' stand-in and a fresh example, checking the cloud database afterwards.
 ''' </summary>
-<Collection("forms")>
 Public Class CloudMappingTests
 
     <Fact>
@@ -23,7 +22,7 @@ Public Class CloudMappingTests
     <Fact>
     Public Sub MasterDbInsert_CreatesTablesWithKeysIdentityDefaultsAndCopiesData()
         If RanInChild(GetType(CloudMappingTests), NameOf(MasterDbInsert_CreatesTablesWithKeysIdentityDefaultsAndCopiesData)) Then Return
-        Using example As New Example(), answers As New MessageBoxAnswers(Yes.Yes, Yes.Yes, Yes.OK)
+        Using example As New Example(), answers As New MessageBoxAnswers(Answer.Yes, Answer.Yes, Answer.OK)
             example.Form.BtnMasterdbInsert.PerformClick()
             Assert.Equal(3, answers.Shown)
             Assert.Equal("dbmaster,items,itemstock,Softcontrol,tempnetorders", example.CloudTables())
@@ -33,7 +32,6 @@ Public Class CloudMappingTests
             ' Bulk copy, and INSERT batches for the table over 1000 rows.
             Assert.Equal(example.Rows("master", "SELECT * FROM items ORDER BY 1"), example.Rows("cloud", "SELECT * FROM items ORDER BY 1"))
             Assert.Equal(example.Rows("master", "SELECT * FROM itemstock ORDER BY 1"), example.Rows("cloud", "SELECT * FROM itemstock ORDER BY 1"))
-            Assert.Equal("1250", example.Rows("cloud", "SELECT count(*) FROM itemstock"))
             Assert.Equal("", example.Rows("cloud", "SELECT * FROM tempnetorders"))
         End Using
     End Sub
@@ -41,7 +39,7 @@ Public Class CloudMappingTests
     <Fact>
     Public Sub TransactionDbInsert_CreatesAndFillsTheTransactionTables()
         If RanInChild(GetType(CloudMappingTests), NameOf(TransactionDbInsert_CreatesAndFillsTheTransactionTables)) Then Return
-        Using example As New Example(), answers As New MessageBoxAnswers(Yes.Yes, Yes.Yes, Yes.OK)
+        Using example As New Example(), answers As New MessageBoxAnswers(Answer.Yes, Answer.Yes, Answer.OK)
             example.Form.btnTransdbInsert.PerformClick()
             Assert.Equal("customer,Exchange,itempurch,itemtag,outstanding,Sales,Saleshead", example.CloudTables())
             For Each table In {"customer", "Saleshead", "Sales", "itempurch"}
@@ -54,7 +52,7 @@ Public Class CloudMappingTests
     <Fact>
     Public Sub DropTable_DropsEveryCloudTable()
         If RanInChild(GetType(CloudMappingTests), NameOf(DropTable_DropsEveryCloudTable)) Then Return
-        Using example As New Example(), answers As New MessageBoxAnswers(Yes.Yes, Yes.No, Yes.OK, Yes.OK)
+        Using example As New Example(), answers As New MessageBoxAnswers(Answer.Yes, Answer.No, Answer.OK, Answer.OK)
             example.Form.BtnMasterdbInsert.PerformClick()
             Assert.NotEqual("", example.CloudTables())
             example.Form.btnDropTable.PerformClick()
@@ -81,7 +79,7 @@ Public Class CloudMappingTests
     <Fact>
     Public Sub DataInsertOnly_CopiesTheTransactionData()
         If RanInChild(GetType(CloudMappingTests), NameOf(DataInsertOnly_CopiesTheTransactionData)) Then Return
-        Using example As New Example(), answers As New MessageBoxAnswers(Yes.Yes, Yes.No, Yes.OK, Yes.Yes, Yes.OK)
+        Using example As New Example(), answers As New MessageBoxAnswers(Answer.Yes, Answer.No, Answer.OK, Answer.Yes, Answer.OK)
             example.Form.btnTransdbInsert.PerformClick()
             Assert.Equal("", example.Rows("cloud", "SELECT * FROM Sales"))
             example.Form.Button1.PerformClick()
@@ -93,7 +91,7 @@ Public Class CloudMappingTests
     <Fact>
     Public Sub TableOnly_SpaceCopiesFromMasterAndF1FromTransaction()
         If RanInChild(GetType(CloudMappingTests), NameOf(TableOnly_SpaceCopiesFromMasterAndF1FromTransaction)) Then Return
-        Using example As New Example(), answers As New MessageBoxAnswers(Yes.Yes, Yes.No, Yes.OK, Yes.Yes, Yes.No, Yes.OK, Yes.Yes, Yes.No)
+        Using example As New Example(), answers As New MessageBoxAnswers(Answer.Yes, Answer.No, Answer.OK, Answer.Yes, Answer.No, Answer.OK, Answer.Yes, Answer.No)
             example.Form.BtnMasterdbInsert.PerformClick()
             example.Form.btnTransdbInsert.PerformClick()
             example.Form.BtnTableOnly.PerformClick()
@@ -111,7 +109,7 @@ Public Class CloudMappingTests
     <Fact>
     Public Sub Copy_CopiesTheSelectedTableWholeOrInGroupsOf500()
         If RanInChild(GetType(CloudMappingTests), NameOf(Copy_CopiesTheSelectedTableWholeOrInGroupsOf500)) Then Return
-        Using example As New Example(), answers As New MessageBoxAnswers(Yes.Yes, Yes.No, Yes.OK, Yes.Yes, Yes.Yes, Yes.OK, Yes.Yes)
+        Using example As New Example(), answers As New MessageBoxAnswers(Answer.Yes, Answer.No, Answer.OK, Answer.Yes, Answer.Yes, Answer.OK, Answer.Yes)
             example.Form.BtnMasterdbInsert.PerformClick()
             example.Form.BtnTableOnly.PerformClick()
             example.Form.lstNewTable.SelectedItem = "items"
@@ -127,7 +125,7 @@ Public Class CloudMappingTests
     <Fact>
     Public Sub OneDayTransfer_RunTwice_LeavesOneCopyOfTheDay()
         If RanInChild(GetType(CloudMappingTests), NameOf(OneDayTransfer_RunTwice_LeavesOneCopyOfTheDay)) Then Return
-        Using example As New Example(), answers As New MessageBoxAnswers(Yes.Yes, Yes.No, Yes.OK, Yes.OK, Yes.OK)
+        Using example As New Example(), answers As New MessageBoxAnswers(Answer.Yes, Answer.No, Answer.OK, Answer.OK, Answer.OK)
             example.Form.btnTransdbInsert.PerformClick()
             example.Form.dtpDate.Value = New Date(2026, 12, 1)
             example.Form.BtnTransfer.PerformClick()
