@@ -9,7 +9,7 @@ Public Class CloudMappingTests
 
     <Fact>
     Public Sub Load_OpensMasterTransactionAndCloudDatabases()
-        If RanInChild(GetType(CloudMappingTests), NameOf(Load_OpensMasterTransactionAndCloudDatabases)) Then Return
+        If RanInChild(GetType(CloudMappingTests)) Then Return
         Using example As New Example()
             Assert.Equal("C01Admindb", example.Form.A_MasterName)
             Assert.Equal("C01Trans", example.Form.A_tranName)
@@ -21,7 +21,7 @@ Public Class CloudMappingTests
 
     <Fact>
     Public Sub MasterDbInsert_CreatesTablesWithKeysIdentityDefaultsAndCopiesData()
-        If RanInChild(GetType(CloudMappingTests), NameOf(MasterDbInsert_CreatesTablesWithKeysIdentityDefaultsAndCopiesData)) Then Return
+        If RanInChild(GetType(CloudMappingTests)) Then Return
         Using example As New Example(), answers As New MessageBoxAnswers(Answer.Yes, Answer.Yes, Answer.OK)
             example.Form.BtnMasterdbInsert.PerformClick()
             Assert.Equal(3, answers.Shown)
@@ -30,20 +30,20 @@ Public Class CloudMappingTests
                          example.Rows("cloud", "SELECT name, type, ""notnull"", dflt_value, pk FROM pragma_table_info('items')").Replace(ControlChars.Lf, ","))
             Assert.Contains("constraint PK_items Primary key", example.Query("cloud", "SELECT sql FROM sqlite_master WHERE name = 'items'").Rows(0)(0).ToString())
             ' Bulk copy, and INSERT batches for the table over 1000 rows.
-            Assert.Equal(example.Rows("master", "SELECT * FROM items ORDER BY 1"), example.Rows("cloud", "SELECT * FROM items ORDER BY 1"))
-            Assert.Equal(example.Rows("master", "SELECT * FROM itemstock ORDER BY 1"), example.Rows("cloud", "SELECT * FROM itemstock ORDER BY 1"))
+            example.AssertCopied("master", "items")
+            example.AssertCopied("master", "itemstock")
             Assert.Equal("", example.Rows("cloud", "SELECT * FROM tempnetorders"))
         End Using
     End Sub
 
     <Fact>
     Public Sub TransactionDbInsert_CreatesAndFillsTheTransactionTables()
-        If RanInChild(GetType(CloudMappingTests), NameOf(TransactionDbInsert_CreatesAndFillsTheTransactionTables)) Then Return
+        If RanInChild(GetType(CloudMappingTests)) Then Return
         Using example As New Example(), answers As New MessageBoxAnswers(Answer.Yes, Answer.Yes, Answer.OK)
             example.Form.btnTransdbInsert.PerformClick()
             Assert.Equal("customer,Exchange,itempurch,itemtag,outstanding,Sales,Saleshead", example.CloudTables())
             For Each table In {"customer", "Saleshead", "Sales", "itempurch"}
-                Assert.Equal(example.Rows("tran", "SELECT * FROM " & table & " ORDER BY 1, 2"), example.Rows("cloud", "SELECT * FROM " & table & " ORDER BY 1, 2"))
+                example.AssertCopied("tran", table)
             Next
             Assert.Contains("constraint PK_saleshead Primary key", example.Query("cloud", "SELECT sql FROM sqlite_master WHERE name = 'Saleshead'").Rows(0)(0).ToString())
         End Using
@@ -51,7 +51,7 @@ Public Class CloudMappingTests
 
     <Fact>
     Public Sub DropTable_DropsEveryCloudTable()
-        If RanInChild(GetType(CloudMappingTests), NameOf(DropTable_DropsEveryCloudTable)) Then Return
+        If RanInChild(GetType(CloudMappingTests)) Then Return
         Using example As New Example(), answers As New MessageBoxAnswers(Answer.Yes, Answer.No, Answer.OK, Answer.OK)
             example.Form.BtnMasterdbInsert.PerformClick()
             Assert.NotEqual("", example.CloudTables())
@@ -63,7 +63,7 @@ Public Class CloudMappingTests
 
     <Fact>
     Public Sub SpInsert_CopiesTheProceduresOfBothDatabasesButNotCompare()
-        If RanInChild(GetType(CloudMappingTests), NameOf(SpInsert_CopiesTheProceduresOfBothDatabasesButNotCompare)) Then Return
+        If RanInChild(GetType(CloudMappingTests)) Then Return
         Using example As New Example()
             example.Form.BtnSP_Insert.PerformClick()
             example.Form.BtnspTransaction.PerformClick()
@@ -78,19 +78,19 @@ Public Class CloudMappingTests
 
     <Fact>
     Public Sub DataInsertOnly_CopiesTheTransactionData()
-        If RanInChild(GetType(CloudMappingTests), NameOf(DataInsertOnly_CopiesTheTransactionData)) Then Return
+        If RanInChild(GetType(CloudMappingTests)) Then Return
         Using example As New Example(), answers As New MessageBoxAnswers(Answer.Yes, Answer.No, Answer.OK, Answer.Yes, Answer.OK)
             example.Form.btnTransdbInsert.PerformClick()
             Assert.Equal("", example.Rows("cloud", "SELECT * FROM Sales"))
             example.Form.Button1.PerformClick()
             Assert.Equal(5, answers.Shown)
-            Assert.Equal(example.Rows("tran", "SELECT * FROM Sales ORDER BY 1"), example.Rows("cloud", "SELECT * FROM Sales ORDER BY 1"))
+            example.AssertCopied("tran", "Sales")
         End Using
     End Sub
 
     <Fact>
     Public Sub TableOnly_SpaceCopiesFromMasterAndF1FromTransaction()
-        If RanInChild(GetType(CloudMappingTests), NameOf(TableOnly_SpaceCopiesFromMasterAndF1FromTransaction)) Then Return
+        If RanInChild(GetType(CloudMappingTests)) Then Return
         Using example As New Example(), answers As New MessageBoxAnswers(Answer.Yes, Answer.No, Answer.OK, Answer.Yes, Answer.No, Answer.OK, Answer.Yes, Answer.No)
             example.Form.BtnMasterdbInsert.PerformClick()
             example.Form.btnTransdbInsert.PerformClick()
@@ -98,33 +98,33 @@ Public Class CloudMappingTests
             Assert.Equal({"dbmaster", "items", "itemstock", "Softcontrol"}, example.Form.lstNewTable.Items.Cast(Of String)())
             example.Form.lstNewTable.SelectedItem = "items"
             PressKey(example.Form.lstNewTable, Keys.Space)
-            Assert.Equal(example.Rows("master", "SELECT * FROM items ORDER BY 1"), example.Rows("cloud", "SELECT * FROM items ORDER BY 1"))
+            example.AssertCopied("master", "items")
             example.Form.BtnTableOnly.PerformClick()
             example.Form.lstNewTable.SelectedItem = "Saleshead"
             PressKey(example.Form.lstNewTable, Keys.F1)
-            Assert.Equal(example.Rows("tran", "SELECT * FROM Saleshead ORDER BY 1"), example.Rows("cloud", "SELECT * FROM Saleshead ORDER BY 1"))
+            example.AssertCopied("tran", "Saleshead")
         End Using
     End Sub
 
     <Fact>
     Public Sub Copy_CopiesTheSelectedTableWholeOrInGroupsOf500()
-        If RanInChild(GetType(CloudMappingTests), NameOf(Copy_CopiesTheSelectedTableWholeOrInGroupsOf500)) Then Return
+        If RanInChild(GetType(CloudMappingTests)) Then Return
         Using example As New Example(), answers As New MessageBoxAnswers(Answer.Yes, Answer.No, Answer.OK, Answer.Yes, Answer.Yes, Answer.OK, Answer.Yes)
             example.Form.BtnMasterdbInsert.PerformClick()
             example.Form.BtnTableOnly.PerformClick()
             example.Form.lstNewTable.SelectedItem = "items"
             example.Form.BtnCopyTableWise.PerformClick()
-            Assert.Equal(example.Rows("master", "SELECT * FROM items ORDER BY 1"), example.Rows("cloud", "SELECT * FROM items ORDER BY 1"))
+            example.AssertCopied("master", "items")
             example.Form.lstNewTable.SelectedItem = "itemstock"
             example.Form.BtnCopyTableWise.PerformClick()
             Assert.Equal(7, answers.Shown)
-            Assert.Equal(example.Rows("master", "SELECT * FROM itemstock ORDER BY 1"), example.Rows("cloud", "SELECT * FROM itemstock ORDER BY 1"))
+            example.AssertCopied("master", "itemstock")
         End Using
     End Sub
 
     <Fact>
     Public Sub OneDayTransfer_RunTwice_LeavesOneCopyOfTheDay()
-        If RanInChild(GetType(CloudMappingTests), NameOf(OneDayTransfer_RunTwice_LeavesOneCopyOfTheDay)) Then Return
+        If RanInChild(GetType(CloudMappingTests)) Then Return
         Using example As New Example(), answers As New MessageBoxAnswers(Answer.Yes, Answer.No, Answer.OK, Answer.OK, Answer.OK)
             example.Form.btnTransdbInsert.PerformClick()
             example.Form.dtpDate.Value = New Date(2026, 12, 1)
@@ -142,7 +142,7 @@ Public Class CloudMappingTests
 
     <Fact>
     Public Sub Exit_EndsTheProgram()
-        If RanInChild(GetType(CloudMappingTests), NameOf(Exit_EndsTheProgram)) Then Return
+        If RanInChild(GetType(CloudMappingTests)) Then Return
         Using example As New Example()
             example.Form.BtnExit.PerformClick()
             Assert.Fail("Exit did not end the program.")

@@ -19,7 +19,7 @@ Public Module Child
     End Sub
 
     ''' <summary>In the test host, runs the test in a child process and returns True; in the child, False.</summary>
-    Public Function RanInChild(ByVal test As Type, ByVal method As String) As Boolean
+    Public Function RanInChild(ByVal test As Type, <Runtime.CompilerServices.CallerMemberName> Optional ByVal method As String = "") As Boolean
         If Path.GetFileName(Environment.GetCommandLineArgs()(0)) = "CloudMapping.Tests.exe" Then Return False
         Dim start As New Diagnostics.ProcessStartInfo("mono", "CloudMapping.Tests.exe " & test.FullName & " " & method) With {
             .UseShellExecute = False, .RedirectStandardError = True, .WorkingDirectory = Environment.CurrentDirectory}
@@ -77,6 +77,11 @@ Public Class Example
         Next
         Return String.Join(ControlChars.Lf, lines)
     End Function
+
+    ''' <summary>The cloud table holds the same rows as the source database's table of that name.</summary>
+    Public Sub AssertCopied(ByVal database As String, ByVal table As String)
+        Assert.Equal(Rows(database, "SELECT * FROM " & table & " ORDER BY 1, 2"), Rows("cloud", "SELECT * FROM " & table & " ORDER BY 1, 2"))
+    End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Form.Dispose()
