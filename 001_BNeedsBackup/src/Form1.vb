@@ -49,6 +49,10 @@ Public Class Form1
                 If Dir(Application.StartupPath & "\gst.zip") <> "" Then
                     Kill(Application.StartupPath & "\gst.zip")
                 End If
+                Using client As New WebClient()
+                    System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls12
+                    client.DownloadFile("https://www.vendor.example/downloads/gst.zip", Application.StartupPath & "\gst.zip")
+                End Using
                 If Dir(Application.StartupPath & "\BNeedsNewold.exe") <> "" Then
                     Kill(Application.StartupPath & "\BNeedsNewold.exe")
                 End If
@@ -64,14 +68,18 @@ Public Class Form1
                     System.IO.File.Move(Application.StartupPath & "\BNeeds_Installation.exe", Application.StartupPath & "\BNeeds_InstallationOLD.exe")
                 End If
 
-                Using client As New WebClient()
-                    System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls12
-                    client.DownloadFile("https://www.vendor.example/downloads/gst.zip", Application.StartupPath & "\gst.zip")
-                End Using
                 Dim rarFilePath As String = Application.StartupPath & "\gst.zip"
                 Dim extractFolder As String = Application.StartupPath & "\" ' Replace with the desired extraction folder path
 
-                ExtractZipUsingWinRAR(rarFilePath, extractFolder)
+                If ExtractZipUsingWinRAR(rarFilePath, extractFolder) = False Then
+                    ' Nothing was unpacked, so the old programs take back their names.
+                    If System.IO.File.Exists(Application.StartupPath & "\BNeedsNewold.exe") = True Then
+                        System.IO.File.Move(Application.StartupPath & "\BNeedsNewold.exe", Application.StartupPath & "\BNeedsNew.exe")
+                    End If
+                    If System.IO.File.Exists(Application.StartupPath & "\BNeeds_InstallationOLD.exe") = True Then
+                        System.IO.File.Move(Application.StartupPath & "\BNeeds_InstallationOLD.exe", Application.StartupPath & "\BNeeds_Installation.exe")
+                    End If
+                End If
             Catch ex As Exception
                 Console.WriteLine("Error: " & ex.Message)
             End Try

@@ -20,20 +20,24 @@ Public Class UpdateTests
 
     <Fact>
     Public Sub ServerUnreachable_PrintsTheErrorAndEndsLeavingTheProgramsAlone()
-        Dim updater As New Updater(withWinRAR:=True)
-        Updater.Run("pkill", "-x vsftpd")
-        Using program = updater.StartProgram()
-            Dim output = program.StandardOutput.ReadToEnd()
-            Assert.True(program.WaitForExit(60000))
-            Assert.Contains("Error: ", output)
-        End Using
-        Assert.Equal("old BNeedsNew", updater.Read("BNeedsNew.exe"))
-        Assert.Null(updater.Read("BNeedsNewold.exe"))
-        Assert.Null(updater.Read("gst.zip"))
+        ' The FTP server, then the web server that gst.zip comes from.
+        For Each server In {"vsftpd", "openssl"}
+            Dim updater As New Updater(withWinRAR:=True)
+            Updater.Run("pkill", "-x " & server)
+            Using program = updater.StartProgram()
+                Dim output = program.StandardOutput.ReadToEnd()
+                Assert.True(program.WaitForExit(60000))
+                Assert.Contains("Error: ", output)
+            End Using
+            Assert.Equal("old BNeedsNew", updater.Read("BNeedsNew.exe"))
+            Assert.Equal("old BNeeds_Installation", updater.Read("BNeeds_Installation.exe"))
+            Assert.Null(updater.Read("BNeedsNewold.exe"))
+            Assert.Null(updater.Read("gst.zip"))
+        Next
     End Sub
 
     <Fact>
-    Public Sub NoWinRAR_ShowsTheMessageAndEndsWhenItIsClosed()
+    Public Sub NoWinRAR_ShowsTheMessageAndEndsWhenItIsClosed_GivingTheOldProgramsBackTheirNames()
         Dim updater As New Updater(withWinRAR:=False)
         Using program = updater.StartProgram()
             Dim message = Updater.Run("xdotool", "search --sync --name ^BNeedsBackup$").StandardOutput.ReadLine()
@@ -42,7 +46,8 @@ Public Class UpdateTests
             Updater.Run("xdotool", "key --window " & message & " Return")
             Assert.True(program.WaitForExit(10000))
         End Using
-        Assert.Null(updater.Read("BNeedsNew.exe"))
+        Assert.Equal("old BNeedsNew", updater.Read("BNeedsNew.exe"))
+        Assert.Equal("old BNeeds_Installation", updater.Read("BNeeds_Installation.exe"))
     End Sub
 
     ''' <summary>

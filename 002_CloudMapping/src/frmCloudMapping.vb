@@ -24,6 +24,7 @@ Public Class frmCloudMapping
     Dim sql As String
 
     Private Sub BtnMasterdbInsert_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnMasterdbInsert.Click
+        lstNewTable.Items.Clear()
         sql = "Select Name from sysobjects where Xtype = 'u' and Name not like 'temp%'"
         Dim dt As New DataTable
         dt = ReturnDT(sql)
@@ -86,18 +87,18 @@ Public Class frmCloudMapping
         dbuserid = Mid(strm.ReadLine(), 19)
         dbLoginType = Mid(strm.ReadLine(), 19)
         dbInd = Mid(strm.ReadLine(), 19)
+        strm.Close()
 
         ' The master database name is the company id followed by "Admindb". For example, company
         ' id 01 gives "01Admindb".
         A_MasterName = strCompid & "Admindb"
 
         ' Only "S" uses a SQL login on the Admindb database. Any other value uses Windows
-        ' authentication with master as the catalog, so unqualified names in later queries on this
-        ' connection resolve in master.
+        ' authentication on the same database.
         If dbLoginType = "S" Then
             strcn = String.Format("Persist Security Info = False;Data Source =" + dbServer + ";Initial Catalog =" + A_MasterName + ";user id =" + dbuserid + ";password=" + dbpwd + ";")
         Else
-            strcn = String.Format("Integrated Security=SSPI;Persist Security Info=False;Data Source =" + dbServer + ";Initial Catalog =master")
+            strcn = String.Format("Integrated Security=SSPI;Persist Security Info=False;Data Source =" + dbServer + ";Initial Catalog =" + A_MasterName)
         End If
         conmaster = New SqlConnection(strcn)
         conmaster.Open()
@@ -113,7 +114,7 @@ Public Class frmCloudMapping
             If dbLoginType = "S" Then
                 strcn = String.Format("Persist Security Info = False;Data Source =" + dbServer + ";Initial Catalog =" + A_tranName + ";user id =" + dbuserid + ";password=" + dbpwd + ";")
             Else
-                strcn = String.Format("Integrated Security=SSPI;Persist Security Info=False;Data Source =" + dbServer + ";Initial Catalog =master")
+                strcn = String.Format("Integrated Security=SSPI;Persist Security Info=False;Data Source =" + dbServer + ";Initial Catalog =" + A_tranName)
             End If
             contran = New SqlConnection(strcn)
             contran.Open()
@@ -234,11 +235,14 @@ Public Class frmCloudMapping
     End Sub
     ''' <summary>
     ''' Builds a CREATE TABLE statement from the syscolumns of dbname. PrimaryCol is the name of the
-    ''' clustered primary-key index covering the column, and it is reused as the constraint name.
+    ''' clustered primary-key index covering the column, and it is reused as the constraint name of
+    ''' the key over all such columns.
     ''' TextCol is the text of the column's default.
     ''' </summary>
     Public Function TableString(ByVal TableName As String, ByVal dbname As String) As String
         Dim str, str1 As String
+        Dim strKey As String = ""
+        Dim strKeyName As String = ""
         sql = " select t.name,c.name as colname,c.xusertype"
         sql = sql & " ,(select name from master..systypes as x where x.xusertype=c.xusertype) as type"
         sql = sql & " ,c.length,c.prec,c.scale,c.colstat"
@@ -254,18 +258,20 @@ Public Class frmCloudMapping
             Dim dr As DataRow
             dr = dtb.Rows(i)
             If dr!Primarycol.ToString <> "" Then
-                If dr!type.ToString = "int" Or dr!type.ToString = "image" Or dr!type.ToString = "bit" Or dr!type.ToString = "smalldatetime" Or dr!type.ToString = "float" Or dr!type.ToString = "datetime" Or dr!type.ToString = "Image" Or dr!type.ToString = "Bit" Or dr!type.ToString = "Real" Or dr!type.ToString = "bigint" Or dr!type.ToString = "smallint" Or dr!type.ToString = "tinyint" Or dr!type.ToString = "uniqueidentifier" Or LCase(dr!type.ToString) = "text" Then
+                strKey = strKey & "," & dr!colname.ToString
+                strKeyName = dr!Primarycol.ToString
+                If dr!type.ToString = "int" Or dr!type.ToString = "image" Or dr!type.ToString = "bit" Or dr!type.ToString = "smalldatetime" Or dr!type.ToString = "float" Or dr!type.ToString = "datetime" Or dr!type.ToString = "Image" Or dr!type.ToString = "Bit" Or dr!type.ToString = "Real" Or dr!type.ToString = "bigint" Or dr!type.ToString = "smallint" Or dr!type.ToString = "tinyint" Or dr!type.ToString = "uniqueidentifier" Or LCase(dr!type.ToString) = "text" Or LCase(dr!type.ToString) = "money" Or LCase(dr!type.ToString) = "smallmoney" Or LCase(dr!type.ToString) = "ntext" Or LCase(dr!type.ToString) = "date" Or LCase(dr!type.ToString) = "xml" Then
                     ' colstat 1 marks an identity column. The identity is emitted without seed or
                     ' increment, so the server's default of (1,1) applies.
                     If dr!colStat.ToString = 1 Then
-                        str = str & "," & dr!colname.ToString & " " & dr!type.ToString & " identity   constraint " & dr!Primarycol.ToString & " Primary key "
+                        str = str & "," & dr!colname.ToString & " " & dr!type.ToString & " identity "
                     Else
-                        str = str & "," & dr!colname.ToString & "  " & dr!type.ToString & " " & "constraint " & dr!Primarycol.ToString & " Primary key "
+                        str = str & "," & dr!colname.ToString & "  " & dr!type.ToString & " "
                     End If
                 ElseIf dr!type.ToString = "numeric" Or dr!type.ToString = "decimal" Then
-                    str = str & "," & dr!colname.ToString & "   " & dr!type.ToString & "(" & dr!prec.ToString & "," & dr!scale.ToString & ") constraint " & dr!Primarycol.ToString & " Primary key "
+                    str = str & "," & dr!colname.ToString & "   " & dr!type.ToString & "(" & dr!prec.ToString & "," & dr!scale.ToString & ") "
                 Else
-                    str = str & "," & dr!colname.ToString & "  " & dr!type.ToString & " (" & dr!length.ToString & ") constraint " & dr!Primarycol.ToString & " Primary key "
+                    str = str & "," & dr!colname.ToString & "  " & dr!type.ToString & " (" & dr!length.ToString & ") "
                 End If
             Else
                 ' str1 carries the default only for the current column and is cleared after it.
@@ -276,7 +282,7 @@ Public Class frmCloudMapping
                     End If
                 End If
 
-                If dr!type.ToString = "int" Or dr!type.ToString = "bit" Or dr!type.ToString = "image" Or dr!type.ToString = "smalldatetime" Or dr!type.ToString = "float" Or dr!type.ToString = "datetime" Or dr!type.ToString = "Image" Or dr!type.ToString = "Bit" Or dr!type.ToString = "Real" Or dr!type.ToString = "bigint" Or dr!type.ToString = "smallint" Or dr!type.ToString = "tinyint" Or dr!type.ToString = "uniqueidentifier" Or LCase(dr!type.ToString) = "text" Then
+                If dr!type.ToString = "int" Or dr!type.ToString = "bit" Or dr!type.ToString = "image" Or dr!type.ToString = "smalldatetime" Or dr!type.ToString = "float" Or dr!type.ToString = "datetime" Or dr!type.ToString = "Image" Or dr!type.ToString = "Bit" Or dr!type.ToString = "Real" Or dr!type.ToString = "bigint" Or dr!type.ToString = "smallint" Or dr!type.ToString = "tinyint" Or dr!type.ToString = "uniqueidentifier" Or LCase(dr!type.ToString) = "text" Or LCase(dr!type.ToString) = "money" Or LCase(dr!type.ToString) = "smallmoney" Or LCase(dr!type.ToString) = "ntext" Or LCase(dr!type.ToString) = "date" Or LCase(dr!type.ToString) = "xml" Then
                     If dr!colStat.ToString = 1 Then
                         str = str & "," & dr!colname.ToString & " " & dr!type.ToString & " " & "identity "
                     Else
@@ -291,6 +297,11 @@ Public Class frmCloudMapping
             End If
             dr = Nothing
         Next
+        ' The primary key is one constraint over all its columns, for example ",constraint PK_sales
+        ' Primary key (Entrefno,ItemId)".
+        If strKey <> "" Then
+            str = str & ",constraint " & strKeyName & " Primary key (" & Mid(strKey, 2) & ")"
+        End If
         ' Mid from position 2 drops the leading comma. For example, ",a int,b bit" becomes "a
         ' int,b bit".
         str = " Create table " & TableName & "( " & Mid(str, 2, Len(str)) & " )"
@@ -320,7 +331,7 @@ Public Class frmCloudMapping
     End Sub
     ''' <summary>
     ''' Empties the cloud table, then re-sends every row as generated INSERT statements. An
-    ''' exception stops the copy without any message, and rows from batches already executed stay in
+    ''' exception stops the copy with its message, and rows from batches already executed stay in
     ''' the cloud table.
     ''' </summary>
     Public Sub DataAddRecord(ByVal dbname As String, ByVal Tablename As String)
@@ -386,7 +397,7 @@ Public Class frmCloudMapping
                 End If
             End If
         Catch ex As Exception
-
+            MsgBox(Err.Description)
         End Try
     End Sub
     ''' <summary>
@@ -444,7 +455,7 @@ Public Class frmCloudMapping
             End If
 
         Catch ex As Exception
-
+            MsgBox(Err.Description)
         End Try
     End Sub
     ''' <summary>

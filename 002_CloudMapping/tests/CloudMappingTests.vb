@@ -8,21 +8,31 @@ Imports Answer = System.Windows.Forms.DialogResult
 Public Class CloudMappingTests
 
     <Fact>
-    Public Sub Load_OpensMasterTransactionAndCloudDatabases()
+    Public Sub Load_OpensMasterTransactionAndCloudDatabases_WithEitherLogin()
         If RanInChild(GetType(CloudMappingTests)) Then Return
-        Using example As New Example()
-            Assert.Equal("C01Admindb", example.Form.A_MasterName)
-            Assert.Equal("C01Trans", example.Form.A_tranName)
-            Assert.Equal(1, example.Form.ReturnDT("Select Name from sysobjects where Name = 'Softcontrol'").Rows.Count)
-            Assert.Equal(1, example.Form.ReturnDTTran("Select Name from sysobjects where Name = 'Saleshead'").Rows.Count)
-            Assert.Equal(0, example.Form.ReturnNetDT("Select Name from sysobjects where Xtype = 'U'").Rows.Count)
-        End Using
+        Dim settings = Path.Combine(Application.StartupPath, "Access.nmi")
+        Dim given = File.ReadAllText(settings)
+        Try
+            ' S, a SQL login, and W, Windows authentication (any type but S).
+            For Each loginType In {"S", "W"}
+                File.WriteAllText(settings, given.Replace("Login Type       :S", "Login Type       :" & loginType))
+                Using example As New Example()
+                    Assert.Equal("C01Admindb", example.Form.A_MasterName)
+                    Assert.Equal("C01Trans", example.Form.A_tranName)
+                    Assert.Equal(1, example.Form.ReturnDT("Select Name from sysobjects where Name = 'Softcontrol'").Rows.Count)
+                    Assert.Equal(1, example.Form.ReturnDTTran("Select Name from sysobjects where Name = 'Saleshead'").Rows.Count)
+                    Assert.Equal(0, example.Form.ReturnNetDT("Select Name from sysobjects where Xtype = 'U'").Rows.Count)
+                End Using
+            Next
+        Finally
+            File.WriteAllText(settings, given)
+        End Try
     End Sub
 
     <Fact>
     Public Sub MasterDbInsert_CreatesTablesWithKeysIdentityDefaultsAndCopiesData()
         If RanInChild(GetType(CloudMappingTests)) Then Return
-        Using example As New Example(), answers As New MessageBoxAnswers(Answer.Yes, Answer.Yes, Answer.OK)
+        Using example As New Example(), answers As New MessageBoxAnswers(Answer.Yes, Answer.Yes, Answer.OK, Answer.Yes, Answer.No, Answer.OK)
             example.Form.BtnMasterdbInsert.PerformClick()
             Assert.Equal(3, answers.Shown)
             Assert.Equal("dbmaster,items,itemstock,Softcontrol,tempnetorders", example.CloudTables())
@@ -33,6 +43,10 @@ Public Class CloudMappingTests
             example.AssertCopied("master", "items")
             example.AssertCopied("master", "itemstock")
             Assert.Equal("", example.Rows("cloud", "SELECT * FROM tempnetorders"))
+            ' Again: the cloud has every table now, so none is listed or created.
+            example.Form.BtnMasterdbInsert.PerformClick()
+            Assert.Equal(6, answers.Shown)
+            Assert.Empty(example.Form.lstNewTable.Items)
         End Using
     End Sub
 
@@ -45,7 +59,9 @@ Public Class CloudMappingTests
             For Each table In {"customer", "Saleshead", "Sales", "itempurch"}
                 example.AssertCopied("tran", table)
             Next
-            Assert.Contains("constraint PK_saleshead Primary key", example.Query("cloud", "SELECT sql FROM sqlite_master WHERE name = 'Saleshead'").Rows(0)(0).ToString())
+            Assert.Contains("constraint PK_sales Primary key (Entrefno,ItemId)", example.Query("cloud", "SELECT sql FROM sqlite_master WHERE name = 'Sales'").Rows(0)(0).ToString())
+            Assert.Equal("Entrefno|int|1,Billdate|date|0,NetAmount|money|0,Remarks|ntext|0",
+                         example.Rows("cloud", "SELECT name, lower(type), pk FROM pragma_table_info('Saleshead')").Replace(ControlChars.Lf, ","))
         End Using
     End Sub
 
@@ -91,7 +107,12 @@ Public Class CloudMappingTests
     <Fact>
     Public Sub TableOnly_SpaceCopiesFromMasterAndF1FromTransaction()
         If RanInChild(GetType(CloudMappingTests)) Then Return
-        Using example As New Example(), answers As New MessageBoxAnswers(Answer.Yes, Answer.No, Answer.OK, Answer.Yes, Answer.No, Answer.OK, Answer.Yes, Answer.No)
+        Using example As New Example(), answers As New MessageBoxAnswers(Answer.Yes, Answer.OK, Answer.Yes, Answer.No, Answer.OK, Answer.Yes, Answer.No, Answer.OK, Answer.Yes, Answer.No)
+            ' Before the cloud has the table, Space shows why nothing was copied.
+            example.Form.BtnTableOnly.PerformClick()
+            example.Form.lstNewTable.SelectedItem = "items"
+            PressKey(example.Form.lstNewTable, Keys.Space)
+            Assert.Equal(2, answers.Shown)
             example.Form.BtnMasterdbInsert.PerformClick()
             example.Form.btnTransdbInsert.PerformClick()
             example.Form.BtnTableOnly.PerformClick()
@@ -125,7 +146,7 @@ Public Class CloudMappingTests
     <Fact>
     Public Sub OneDayTransfer_RunTwice_LeavesOneCopyOfTheDay()
         If RanInChild(GetType(CloudMappingTests)) Then Return
-        Using example As New Example(), answers As New MessageBoxAnswers(Answer.Yes, Answer.No, Answer.OK, Answer.OK, Answer.OK)
+        Using example As New Example(), answers As New MessageBoxAnswers(Answer.Yes, Answer.No, Answer.OK, Answer.OK, Answer.OK, Answer.No, Answer.OK, Answer.OK)
             example.Form.btnTransdbInsert.PerformClick()
             example.Form.dtpDate.Value = New Date(2026, 12, 1)
             example.Form.BtnTransfer.PerformClick()
@@ -137,6 +158,14 @@ Public Class CloudMappingTests
             Assert.Equal(example.Rows("tran", "SELECT * FROM itemtag WHERE Trandate = '2026-12-01'"), example.Rows("cloud", "SELECT * FROM itemtag"))
             Assert.Equal(example.Rows("tran", "SELECT * FROM itempurch WHERE dcdate = '2026-12-01'"), example.Rows("cloud", "SELECT * FROM itempurch"))
             Assert.Equal(example.Rows("tran", "SELECT * FROM customer WHERE Entrefno < 200 ORDER BY 1"), example.Rows("cloud", "SELECT * FROM customer ORDER BY 1"))
+            ' The cloud already holds the day's customer (F1 copied them all): the failed insert is
+            ' shown before "Updated".
+            example.Form.BtnTableOnly.PerformClick()
+            example.Form.lstNewTable.SelectedItem = "customer"
+            PressKey(example.Form.lstNewTable, Keys.F1)
+            example.Form.dtpDate.Value = New Date(2026, 12, 2)
+            example.Form.BtnTransfer.PerformClick()
+            Assert.Equal(8, answers.Shown)
         End Using
     End Sub
 

@@ -53,7 +53,7 @@ Namespace Global.System.Data.SqlClient
 
         Private Const TypesView As String =
             "CREATE TEMP VIEW systypes AS SELECT column1 AS name, column2 AS xusertype, column3 AS length FROM (VALUES" &
-            " ('bigint', 127, 8), ('bit', 104, 1), ('char', 175, 1), ('datetime', 61, 8), ('decimal', 106, 17)," &
+            " ('bigint', 127, 8), ('bit', 104, 1), ('char', 175, 1), ('date', 40, 3), ('datetime', 61, 8), ('decimal', 106, 17)," &
             " ('float', 62, 8), ('image', 34, 16), ('int', 56, 4), ('money', 60, 8), ('nchar', 239, 2), ('ntext', 99, 16)," &
             " ('numeric', 108, 17), ('nvarchar', 231, 2), ('real', 59, 4), ('smalldatetime', 58, 4), ('smallint', 52, 2)," &
             " ('text', 35, 16), ('tinyint', 48, 1), ('uniqueidentifier', 36, 16), ('varbinary', 165, 1), ('varchar', 167, 1));"
