@@ -240,7 +240,7 @@ Public Class frmCloudMapping
     ''' TextCol is the text of the column's default.
     ''' </summary>
     Public Function TableString(ByVal TableName As String, ByVal dbname As String) As String
-        Dim str, str1 As String
+        Dim str, strDefault As String
         Dim strKey As String = ""
         Dim strKeyName As String = ""
         sql = " select t.name,c.name as colname,c.xusertype"
@@ -274,11 +274,11 @@ Public Class frmCloudMapping
                     str = str & "," & dr!colname.ToString & "  " & dr!type.ToString & " (" & dr!length.ToString & ") "
                 End If
             Else
-                ' str1 carries the default only for the current column and is cleared after it.
-                ' Identity columns are written without it.
-                If str1 = "" Then
+                ' strDefault carries the default only for the current column and is cleared after
+                ' it. Identity columns are written without it.
+                If strDefault = "" Then
                     If dr!textcol.ToString <> "" Then
-                        str1 = " Default " & dr!textcol.ToString & "  "
+                        strDefault = " Default " & dr!textcol.ToString & "  "
                     End If
                 End If
 
@@ -286,14 +286,14 @@ Public Class frmCloudMapping
                     If dr!colStat.ToString = 1 Then
                         str = str & "," & dr!colname.ToString & " " & dr!type.ToString & " " & "identity "
                     Else
-                        str = str & "," & dr!colname.ToString & "  " & dr!type.ToString & " " & str1
+                        str = str & "," & dr!colname.ToString & "  " & dr!type.ToString & " " & strDefault
                     End If
                 ElseIf dr!type.ToString = "numeric" Or dr!type.ToString = "decimal" Then
-                    str = str & "," & dr!colname.ToString & "   " & dr!type.ToString & "(" & dr!prec.ToString & "," & dr!scale.ToString & ") " & str1
+                    str = str & "," & dr!colname.ToString & "   " & dr!type.ToString & "(" & dr!prec.ToString & "," & dr!scale.ToString & ") " & strDefault
                 Else
-                    str = str & "," & dr!colname.ToString & "  " & dr!type.ToString & " (" & dr!length.ToString & ")" & str1
+                    str = str & "," & dr!colname.ToString & "  " & dr!type.ToString & " (" & dr!length.ToString & ")" & strDefault
                 End If
-                str1 = ""
+                strDefault = ""
             End If
             dr = Nothing
         Next
@@ -316,14 +316,14 @@ Public Class frmCloudMapping
     ''' must match the DataTable. NetCon is closed after each write, and callers reopen it before
     ''' use.
     ''' </summary>
-    Sub BulkInsertQry(ByVal TableName As String, ByVal Db As DataTable)
+    Sub BulkInsertQry(ByVal TableName As String, ByVal dt As DataTable)
         Try
             Dim bulk As SqlBulkCopy = New SqlBulkCopy(NetCon)
             bulk.DestinationTableName = TableName
             If NetCon.State <> ConnectionState.Open Then
                 NetCon.Open()
             End If
-            bulk.WriteToServer(Db)
+            bulk.WriteToServer(dt)
             NetCon.Close()
         Catch ex As Exception
             MsgBox(Err.Description)
@@ -357,18 +357,18 @@ Public Class frmCloudMapping
             If tb.Rows.Count > 0 Then
                 For i = 0 To tb.Rows.Count - 1
                     str = ""
-                    For Mi = 0 To tb.Columns.Count - 1
+                    For col = 0 To tb.Columns.Count - 1
                         If str <> "" Then
-                            If System.DBNull.Value.Equals(tb.Rows(i)(Mi)) Then
+                            If System.DBNull.Value.Equals(tb.Rows(i)(col)) Then
                                 str = str & ",NULL"
                             Else
-                                str = str & ",'" & Replace(tb.Rows(i)(Mi), "'", "''") & "'"
+                                str = str & ",'" & Replace(tb.Rows(i)(col), "'", "''") & "'"
                             End If
                         Else
-                            If System.DBNull.Value.Equals(tb.Rows(i)(Mi)) Then
+                            If System.DBNull.Value.Equals(tb.Rows(i)(col)) Then
                                 str = "NULL"
                             Else
-                                str = "'" & Replace(tb.Rows(i)(Mi), "'", "''") & "'"
+                                str = "'" & Replace(tb.Rows(i)(col), "'", "''") & "'"
                             End If
                         End If
                     Next
@@ -421,18 +421,18 @@ Public Class frmCloudMapping
             If tb.Rows.Count > 0 Then
                 For i = 0 To tb.Rows.Count - 1
                     str = ""
-                    For Mi = 0 To tb.Columns.Count - 1
+                    For col = 0 To tb.Columns.Count - 1
                         If str <> "" Then
-                            If System.DBNull.Value.Equals(tb.Rows(i)(Mi)) Then
+                            If System.DBNull.Value.Equals(tb.Rows(i)(col)) Then
                                 str = str & ",NULL"
                             Else
-                                str = str & ",'" & Replace(tb.Rows(i)(Mi), "'", "''") & "'"
+                                str = str & ",'" & Replace(tb.Rows(i)(col), "'", "''") & "'"
                             End If
                         Else
-                            If System.DBNull.Value.Equals(tb.Rows(i)(Mi)) Then
+                            If System.DBNull.Value.Equals(tb.Rows(i)(col)) Then
                                 str = "NULL"
                             Else
-                                str = "'" & Replace(tb.Rows(i)(Mi), "'", "''") & "'"
+                                str = "'" & Replace(tb.Rows(i)(col), "'", "''") & "'"
                             End If
                         End If
                     Next
@@ -484,25 +484,25 @@ Public Class frmCloudMapping
     Sub DataAdd(ByVal dbname As String)
         Dim dt As New DataTable
         sql = "Select Name from " & dbname & "..sysobjects where Xtype = 'u' and Name not like 'temp%'"
-        Dim Trdt As String
+        Dim TableName As String
         Dim tbl As New DataTable
         tbl = ReturnDT(sql)
         For i = 0 To tbl.Rows.Count - 1
-            Trdt = tbl.Rows(i)("Name").ToString
+            TableName = tbl.Rows(i)("Name").ToString
             dt = New DataTable
-            sql = "truncate table " & Trdt & ""
+            sql = "truncate table " & TableName & ""
             If NetCon.State <> ConnectionState.Open Then
                 NetCon.Open()
             End If
             Dim cms As New SqlCommand(sql, NetCon)
             cms.ExecuteNonQuery()
-            sql = "Select * from " & dbname & ".." & Trdt & ""
+            sql = "Select * from " & dbname & ".." & TableName & ""
             dt = ReturnDT(sql)
             If dt.Rows.Count > 1000 Then
-                DataAddRecord(dbname, Trdt)
+                DataAddRecord(dbname, TableName)
             Else
-                BulkInsertQry(Trdt, dt)
-                txtQry.Text = "Data Add to " & Trdt
+                BulkInsertQry(TableName, dt)
+                txtQry.Text = "Data Add to " & TableName
                 txtQry.Refresh()
             End If
 
@@ -607,9 +607,9 @@ Public Class frmCloudMapping
             txtQry.Refresh()
         Next
     End Sub
-    Public Function spString(ByVal TableName As String, ByVal dbname As String) As String
+    Public Function spString(ByVal spName As String, ByVal dbname As String) As String
         Dim str As String = ""
-        sql = "sp_helptext " & TableName & ""
+        sql = "sp_helptext " & spName & ""
         ComDT = ReturnDT(sql)
         If ComDT.Rows.Count > 0 Then
             For i = 0 To ComDT.Rows.Count - 1
@@ -657,9 +657,9 @@ Public Class frmCloudMapping
     ''' <summary>
     ''' Same as spString, but reads the text through contran, the transaction database connection.
     ''' </summary>
-    Public Function spStringTran(ByVal TableName As String, ByVal dbname As String) As String
+    Public Function spStringTran(ByVal spName As String, ByVal dbname As String) As String
         Dim str As String = ""
-        sql = "sp_helptext " & TableName & ""
+        sql = "sp_helptext " & spName & ""
         ComDT = ReturnDTTran(sql)
         If ComDT.Rows.Count > 0 Then
             For i = 0 To ComDT.Rows.Count - 1
