@@ -26,8 +26,7 @@ Public Class frmCloudMapping
     Private Sub BtnMasterdbInsert_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnMasterdbInsert.Click
         lstNewTable.Items.Clear()
         sql = "Select Name from sysobjects where Xtype = 'u' and Name not like 'temp%'"
-        Dim dt As New DataTable
-        dt = ReturnDT(sql)
+        Dim dt As DataTable = ReturnDT(sql)
         For i = 0 To dt.Rows.Count - 1
             If CloudTablecheck(dt.Rows(i)("name").ToString) = False Then
                 lstNewTable.Items.Add(dt.Rows(i)("name").ToString)
@@ -37,7 +36,6 @@ Public Class frmCloudMapping
         ' The query above excludes every name starting with temp, and this one adds back only the
         ' tempnet tables.
         sql = "Select Name from sysobjects where Xtype = 'u' and Name like 'tempnet%'"
-        dt = New DataTable
         dt = ReturnDT(sql)
         For i = 0 To dt.Rows.Count - 1
             If CloudTablecheck(dt.Rows(i)("name").ToString) = False Then
@@ -61,8 +59,7 @@ Public Class frmCloudMapping
     Function CloudTablecheck(ByVal TableName As String) As Boolean
         ComDT = New DataTable
         sql = "Select 1 from sysobjects where Name = @TableName and Xtype= 'U'"
-        Dim com As New SqlCommand
-        com = New SqlCommand(sql, NetCon)
+        Dim com As New SqlCommand(sql, NetCon)
         com.Parameters.AddWithValue("@TableName", TableName)
         comDA = New SqlDataAdapter(com)
         comDA.Fill(ComDT)
@@ -73,8 +70,7 @@ Public Class frmCloudMapping
         End If
     End Function
     Public Sub dbConnection()
-        Dim infile As FileStream
-        infile = New FileStream(Application.StartupPath + "\Access.nmi", FileMode.Open)
+        Dim infile As New FileStream(Application.StartupPath + "\Access.nmi", FileMode.Open)
         Dim strm As New StreamReader(infile)
         strm.BaseStream.Seek(0, SeekOrigin.Begin)
         ' Each line of Access.nmi holds its value from character 19 onward, and the lines must be
@@ -107,7 +103,6 @@ Public Class frmCloudMapping
         ' today, and the first row wins if several match. With no match, A_tranName stays unset
         ' and contran is never opened.
         sql = "Select dbName from dbmaster where '" & Format(Today.Date, "yyyy-MM-dd") & "' between startdate and enddate"
-        ComDT = New DataTable
         ComDT = ReturnDT(sql)
         If ComDT.Rows.Count > 0 Then
             A_tranName = ComDT.Rows(0)("dbname").ToString
@@ -140,7 +135,6 @@ Public Class frmCloudMapping
     ''' </summary>
     Function GetSoftControl(ByVal ctlid As String, ByVal def As String) As String
         Dim Sql As String
-        ComDT = New DataTable
         Sql = "select ctltext from Softcontrol where ctlid='" & Replace(ctlid, "'", "''") & "' and ctltext <> ''"
         ComDT = ReturnDT(Sql)
         If ComDT.Rows.Count = 0 Then
@@ -159,7 +153,7 @@ Public Class frmCloudMapping
                 conmaster.Open()
             End If
             Dim dtaGrid As New DataTable
-            Dim cmd As New SqlCommand
+            Dim cmd As SqlCommand
             If Tranact = True Then
                 cmd = New SqlCommand(strsql, conmaster, Tran)
             Else
@@ -184,7 +178,7 @@ Public Class frmCloudMapping
                 contran.Open()
             End If
             Dim dtaGrid As New DataTable
-            Dim cmd As New SqlCommand
+            Dim cmd As SqlCommand
             If Tranact = True Then
                 cmd = New SqlCommand(strsql, contran, Tran)
             Else
@@ -205,7 +199,7 @@ Public Class frmCloudMapping
                 NetCon.Open()
             End If
             Dim dtaGrid As New DataTable
-            Dim cmd As New SqlCommand
+            Dim cmd As SqlCommand
             If Tranact = True Then
                 cmd = New SqlCommand(strsql, NetCon, Tran)
             Else
@@ -252,11 +246,9 @@ Public Class frmCloudMapping
 
         sql = sql & " from " & dbname & "..syscolumns as c "
         sql = sql & " inner join " & dbname & "..sysobjects as t on t.id=c.id where t.xtype='u' and t.Name = '" & Replace(TableName, "'", "''") & "'"
-        Dim dtb As New DataTable
-        dtb = ReturnDT(sql)
+        Dim dtb As DataTable = ReturnDT(sql)
         For i = 0 To dtb.Rows.Count - 1
-            Dim dr As DataRow
-            dr = dtb.Rows(i)
+            Dim dr As DataRow = dtb.Rows(i)
             If dr!Primarycol.ToString <> "" Then
                 strKey = strKey & "," & dr!colname.ToString
                 strKeyName = dr!Primarycol.ToString
@@ -338,11 +330,10 @@ Public Class frmCloudMapping
         Try
             Dim cms As SqlCommand
             Dim Columns As String
-            Dim tb1, tb As New DataTable
+            Dim tb As DataTable
             Columns = FetchCol(dbname & ".." & Tablename)
 
             Dim str, strins As String
-            tb = New DataTable
             sql = "truncate table " & Tablename & ""
             If NetCon.State <> ConnectionState.Open Then
                 NetCon.Open()
@@ -408,13 +399,11 @@ Public Class frmCloudMapping
         Try
             Dim cms As SqlCommand
             Dim Columns As String
-            Dim tb1, tb As New DataTable
-            cms = New SqlCommand
+            Dim tb As DataTable
 
             Columns = FetchCol(dbname & ".." & Tablename)
 
             Dim str, strins As String
-            tb = New DataTable
             tb = ReturnDT(sql)
             strins = ""
             Dim n As Integer = 1
@@ -464,13 +453,12 @@ Public Class frmCloudMapping
     ''' </summary>
     Public Function FetchCol(ByVal tblname As String) As String
         Dim st As String = ""
-        Dim dtb As New DataTable
-        dtb = ReturnDT("select * From " & tblname & " where 1 <> 1 ")
+        Dim dtb As DataTable = ReturnDT("select * From " & tblname & " where 1 <> 1 ")
         For i = 0 To dtb.Columns.Count - 1
             If st = "" Then
-                st = dtb.Columns(i).ColumnName.ToString
+                st = dtb.Columns(i).ColumnName
             Else
-                st = st & "," & dtb.Columns(i).ColumnName.ToString
+                st = st & "," & dtb.Columns(i).ColumnName
             End If
         Next
 
@@ -482,14 +470,12 @@ Public Class frmCloudMapping
     ''' even though the master button lists them for creation.
     ''' </summary>
     Sub DataAdd(ByVal dbname As String)
-        Dim dt As New DataTable
+        Dim dt As DataTable
         sql = "Select Name from " & dbname & "..sysobjects where Xtype = 'u' and Name not like 'temp%'"
         Dim TableName As String
-        Dim tbl As New DataTable
-        tbl = ReturnDT(sql)
+        Dim tbl As DataTable = ReturnDT(sql)
         For i = 0 To tbl.Rows.Count - 1
             TableName = tbl.Rows(i)("Name").ToString
-            dt = New DataTable
             sql = "truncate table " & TableName & ""
             If NetCon.State <> ConnectionState.Open Then
                 NetCon.Open()
@@ -520,8 +506,7 @@ Public Class frmCloudMapping
     Private Sub btnTransdbInsert_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnTransdbInsert.Click
         lstNewTable.Items.Clear()
         sql = "Select Name from " & A_tranName & "..sysobjects where Xtype = 'u' and Name not like 'temp%'"
-        Dim dt As New DataTable
-        dt = ReturnDT(sql)
+        Dim dt As DataTable = ReturnDT(sql)
         For i = 0 To dt.Rows.Count - 1
             If CloudTablecheck(dt.Rows(i)("name").ToString) = False Then
                 lstNewTable.Items.Add(dt.Rows(i)("name").ToString)
@@ -545,13 +530,12 @@ Public Class frmCloudMapping
     ''' </summary>
     Private Sub btnDropTable_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDropTable.Click
         Try
-            Dim cms As New SqlCommand
+            Dim cms As SqlCommand
             If NetCon.State <> ConnectionState.Open Then
                 NetCon.Open()
             End If
             sql = "Select Name from sysobjects where Xtype = 'u'"
-            Dim tb As New DataTable
-            tb = ReturnNetDT(sql)
+            Dim tb As DataTable = ReturnNetDT(sql)
 
             For i = 0 To tb.Rows.Count - 1
 
@@ -570,8 +554,7 @@ Public Class frmCloudMapping
     Private Sub BtnSP_Insert_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnSP_Insert.Click
         lstNewTable.Items.Clear()
         sql = "Select Name from sysobjects where Xtype = 'P' and Name not like '%compare%'"
-        Dim dt As New DataTable
-        dt = ReturnDT(sql)
+        Dim dt As DataTable = ReturnDT(sql)
         For i = 0 To dt.Rows.Count - 1
             ' CloudTablecheck matches only user tables, so a procedure is listed unless the cloud
             ' has a table of the same name. spCreate drops any existing cloud copy before
@@ -593,7 +576,6 @@ Public Class frmCloudMapping
 
         For i = 0 To lstNewTable.Items.Count - 1
             sql = "Select 1 from Sysobjects where name = '" & Replace(lstNewTable.Items(i).ToString, "'", "''") & "'"
-            ComDT = New DataTable
             ComDT = ReturnNetDT(sql)
             If ComDT.Rows.Count > 0 Then
                 sql = "Drop Procedure " & lstNewTable.Items(i).ToString & ""
@@ -624,8 +606,7 @@ Public Class frmCloudMapping
     Private Sub BtnspTransaction_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnspTransaction.Click
         lstNewTable.Items.Clear()
         sql = "Select Name from " & A_tranName & "..sysobjects where Xtype = 'P' and Name not like '%compare%'"
-        Dim dt As New DataTable
-        dt = ReturnDT(sql)
+        Dim dt As DataTable = ReturnDT(sql)
         For i = 0 To dt.Rows.Count - 1
             If CloudTablecheck(dt.Rows(i)("name").ToString) = False Then
                 lstNewTable.Items.Add(dt.Rows(i)("name").ToString)
@@ -640,7 +621,6 @@ Public Class frmCloudMapping
 
         For i = 0 To lstNewTable.Items.Count - 1
             sql = "Select 1 from Sysobjects where name = '" & Replace(lstNewTable.Items(i).ToString, "'", "''") & "'"
-            ComDT = New DataTable
             ComDT = ReturnNetDT(sql)
             If ComDT.Rows.Count > 0 Then
                 sql = "Drop Procedure " & lstNewTable.Items(i).ToString & ""
@@ -672,8 +652,7 @@ Public Class frmCloudMapping
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         lstNewTable.Items.Clear()
         sql = "Select Name from " & A_tranName & "..sysobjects where Xtype = 'u' and Name not like 'temp%'"
-        Dim dt As New DataTable
-        dt = ReturnDT(sql)
+        Dim dt As DataTable = ReturnDT(sql)
         If MsgBox("data insert?", MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
             DataAdd(A_tranName)
         End If
@@ -693,8 +672,7 @@ Public Class frmCloudMapping
             sql = "Select Name from " & A_tranName & "..sysobjects where Xtype = 'u' and Name not like 'temp%' order by name"
         End If
 
-        Dim dt As New DataTable
-        dt = ReturnDT(sql)
+        Dim dt As DataTable = ReturnDT(sql)
         For i = 0 To dt.Rows.Count - 1
             lstNewTable.Items.Add(dt.Rows(i)("name").ToString)
         Next
@@ -712,12 +690,11 @@ Public Class frmCloudMapping
     ''' are sent in groups of 500 rows, for example 1250 rows as 500, 500 and 250.
     ''' </summary>
     Public Sub TableDatacopy(ByVal TableName As String, ByVal dbname As String)
-        Dim dt As New DataTable
+        Dim dt As DataTable
         sql = "Select * from " & dbname & ".." & TableName & ""
         dt = ReturnDT(sql)
         If dt.Rows.Count > 1000 Then
-            Dim tab1 As New DataTable
-            tab1 = dt.Clone
+            Dim tab1 As DataTable = dt.Clone
             Dim rcount As Integer = 0
             For i = 0 To dt.Rows.Count - 1
                 tab1.ImportRow(dt.Rows(i))
@@ -784,7 +761,7 @@ Public Class frmCloudMapping
     ''' </summary>
     Private Sub BtnTransfer_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnTransfer.Click
 
-        Dim cms As New SqlCommand
+        Dim cms As SqlCommand
         If NetCon.State <> ConnectionState.Open Then
             NetCon.Open()
         End If
@@ -838,8 +815,7 @@ Public Class frmCloudMapping
         MsgBox("Updated", MsgBoxStyle.OkOnly)
     End Sub
     Public Sub SingleDateTransfer(ByVal sql As String, ByVal dbname As String, ByVal tableName As String)
-        Dim dt As New DataTable
-        dt = ReturnDT(sql)
+        Dim dt As DataTable = ReturnDT(sql)
         SingleDateAddRecord(sql, dbname, tableName)
     End Sub
 End Class
