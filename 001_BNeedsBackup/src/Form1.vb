@@ -20,10 +20,6 @@ Public Class Form1
 
     Private Sub Button1_Click(sender As System.Object, e As System.EventArgs) Handles Button1.Click
         Try
-            Dim dbConn As New SqlConnection
-            Dim comm As New SqlCommand
-            Dim dt As New DataTable()
-            Dim dadapter As New SqlDataAdapter
             Try
 
                 Dim ftpUrl As String = "ftp://vendor.example/Downloads/gst.zip" 'Replace with your FTP server URL and path
@@ -42,7 +38,6 @@ Public Class Form1
                 Dim response As FtpWebResponse = DirectCast(request.GetResponse(), FtpWebResponse)
                 Dim reader As New StreamReader(response.GetResponseStream())
 
-                Dim fileList As New List(Of String)()
                 reader.Close()
                 response.Close()
 
@@ -68,10 +63,10 @@ Public Class Form1
                     System.IO.File.Move(Application.StartupPath & "\BNeeds_Installation.exe", Application.StartupPath & "\BNeeds_InstallationOLD.exe")
                 End If
 
-                Dim rarFilePath As String = Application.StartupPath & "\gst.zip"
+                Dim zipFilePath As String = Application.StartupPath & "\gst.zip"
                 Dim extractFolder As String = Application.StartupPath & "\" ' Replace with the desired extraction folder path
 
-                If ExtractZipUsingWinRAR(rarFilePath, extractFolder) = False Then
+                If ExtractZipUsingWinRAR(zipFilePath, extractFolder) = False Then
                     ' Nothing was unpacked, so the old programs take back their names.
                     If System.IO.File.Exists(Application.StartupPath & "\BNeedsNewold.exe") = True Then
                         System.IO.File.Move(Application.StartupPath & "\BNeedsNewold.exe", Application.StartupPath & "\BNeedsNew.exe")
@@ -90,7 +85,7 @@ Public Class Form1
             End
         End Try
     End Sub
-    Public Function ExtractZipUsingWinRAR(ByVal rarFilePath As String, ByVal extractFolder As String) As Boolean
+    Public Function ExtractZipUsingWinRAR(ByVal zipFilePath As String, ByVal extractFolder As String) As Boolean
         Dim winrarPath As String = "C:\Program Files (x86)\WinRAR\WinRAR.exe" ' Update this path if WinRAR is installed in a different location
 
         ' Check if WinRAR exists
@@ -103,7 +98,7 @@ Public Class Form1
 
         End If
         ' Construct the extraction command
-        Dim cmdArgs As String = " x -o+ """ & rarFilePath & """ """ & extractFolder & """"
+        Dim cmdArgs As String = " x -o+ """ & zipFilePath & """ """ & extractFolder & """"
 
         ' Execute the WinRAR command
         Shell("""" & winrarPath & """" & cmdArgs, vbNormalFocus, False)
